@@ -781,12 +781,12 @@ fBuscaClausulaErr:
         sLimpaRegErro()
 
         fSalvaClausula = True
-        sFonte = fEscapeBarra(pTexto)
+        sFonte = pTexto
         sComando = sComando & " WHERE regCodRegra='" & fEscapeAspas(mCodRegra) & "'"
         R_oCnx.Execute(sComando)
 
-        ' Length is taken after backslash escaping, so each segment holds at most 250 escaped
-        ' characters.
+        ' Length is taken before backslash escaping, and each 250-character segment is escaped on
+        ' its own, so a doubled backslash never falls on a cut.
         iTam = Len6(sFonte)
 
         If iTam = 0 Then
@@ -806,7 +806,7 @@ fBuscaClausulaErr:
             sComando = sComando & " VALUES ("
             sComando = sComando & "'" & fEscapeAspas(mCodRegra) & "',"
             sComando = sComando & (i + 1) & ","
-            sComando = sComando & "'" & oDLL.CR_fCheckTexto(Mid(sFonte, i * 250 + 1, 250)) & "')"
+            sComando = sComando & "'" & oDLL.CR_fCheckTexto(fEscapeBarra(Mid(sFonte, i * 250 + 1, 250))) & "')"
             R_oCnx.Execute(sComando)
 
         Next i

@@ -1747,6 +1747,7 @@ Start:
         R_Semant.R_iEndCod = 0
         R_fOpLog = 0
         R_iNvlCmd = 0
+        R_iSetLinImg = 0
 
         With Erro
             .Codigo = 0

@@ -105,7 +105,7 @@ Module R_Semant
                     Case 210, 211, 212 'var-var
                         desc = "VAR(" & CStr(O1) & ")." & inst & " -> VAR(" & CStr(O2) & ")." & inst
                     Case 221 'var-saldo
-                        desc = "VAR(" & CStr(O1) & ")." & inst & " -> RUB(" & CStr(O2) & ")." & IIf(O2 = 1, "Valor", "Ref")
+                        desc = "VAR(" & CStr(O1) & ")." & inst & " -> RUB(" & CStr(O2) & ")." & IIf(A1 = 1, "Valor", "Ref")
                     Case 230, 231, 232 'var-ri
                         desc = "VAR(" & CStr(O1) & ")." & inst & " -> RI(" & CStr(O2) & ")." & inst
                     Case 240, 241, 242 'var-rg
@@ -354,7 +354,7 @@ Module R_Semant
                         desc = "SETF BRB(" & CStr(O1) & ").Grava=" & CStr(O2)
                     Case 30 'STOP
                         desc = "STOP"
-                    Case 9040 '	BRAKE
+                    Case 40 '	BRAKE
                         desc = "BRAKE"
                 End Select
         End Select
@@ -862,7 +862,7 @@ RotErro:
                     R_Ldr.Erro.Codigo = 64
                     GoTo RotErro
                 End If
-                R_sGeraCod("", 4442, R_Ldr.R_iRGIdx, 0, 0, 0, "", "")
+                R_sGeraCod("", 4402, R_Ldr.R_iRGIdx, 0, 0, 0, "", "")
                 '****************************************************************************
                 '
 
@@ -1018,8 +1018,8 @@ RotErro:
                     GoTo RotErro
                 End If
                 ' The code is the base plus an offset by operand kind whose last digit is the data
-                ' type: variable +typ, rubric +11, RI +20+typ, RG +30+typ, numeric constant +41,
-                ' string constant +42. Example: base 2100 with a Num variable gives 2101, EQL
+                ' type: variable +typ, rubric +11, RI +20+typ, RG +30+typ, date constant +40,
+                ' numeric constant +41, string constant +42. Example: base 2100 with a Num variable gives 2101, EQL
                 ' VAR(n).Num. Every comparison branches to FIMSE<level>, which 1030 or 1035
                 ' resolves later.
                 Select Case R_RotLex.TOKEN.Codigo
@@ -1033,6 +1033,8 @@ RotErro:
                         R_sGeraCod("", R_iCodOp + 42, 0, 0, 0, 0, R_RotLex.TOKEN.Lexeme, "FIMSE" & CStr(R_Ldr.R_iNvlCmd))
                     Case 522
                         R_sGeraCod("", R_iCodOp + 41, 0, 0, 0, 0, R_RotLex.TOKEN.Lexeme, "FIMSE" & CStr(R_Ldr.R_iNvlCmd))
+                    Case 525
+                        R_sGeraCod("", R_iCodOp + 40, 0, 0, 0, 0, R_RotLex.TOKEN.Lexeme, "FIMSE" & CStr(R_Ldr.R_iNvlCmd))
                     Case 524
                         R_sGeraCod("", R_iCodOp + 30 + typ, R_Ldr.R_iRGIdx, 0, 0, 0, "", "FIMSE" & CStr(R_Ldr.R_iNvlCmd))
                 End Select
@@ -1170,7 +1172,7 @@ RotErro:
                                 R_sGeraCod("", 1331, R_Ldr.R_iCodRub, R_RotLex.TOKEN.Campo, W1, 0, "", "")
                             Case 524
 
-                                R_sGeraCod("", 1240, R_Ldr.R_iCodRub, R_RotLex.TOKEN.Campo, W1, 0, "", "")
+                                R_sGeraCod("", 1341, R_Ldr.R_iCodRub, R_RotLex.TOKEN.Campo, W1, 0, "", "")
                         End Select
                     Case 520
                         Select Case R_iAtrLType
@@ -1186,7 +1188,7 @@ RotErro:
 
                                 R_sGeraCod("", 1430 + lTypA, R_Ldr.R_iCodRI, W1, 0, 0, "", "")
                             Case 524
-                                R_sGeraCod("", 1440 + lTypA, R_Ldr.R_iRGIdx, W1, 0, 0, "", "")
+                                R_sGeraCod("", 1440 + lTypA, R_Ldr.R_iCodRI, W1, 0, 0, "", "")
                         End Select
                     ' Constants move with 1610 + type into a VAR, 1630 + type into an RI, 1640 +
                     ' type into an RG, and 1621 into a rubric.
@@ -1358,8 +1360,8 @@ RotErro:
                 R_iSCont = CShort(R_iSCont + 1)
                 If R_iSCont > 1 Then 'QUEBRA LINHA DO FIMSE ANTERIOR Senao
                     ' From the second case on, a jump closes the previous case's body. Its target
-                    ' carries the next label number and is patched when that label is resolved.
-                    R_sGeraCod("", 6010, 0, 0, 0, 0, "", "SEJA" & CStr(R_Ldr.R_iNvlCmd) & CStr(R_iSCont + 1))
+                    ' FIMCASO<level> is the end of the statement, which action 6035 resolves.
+                    R_sGeraCod("", 6010, 0, 0, 0, 0, "", "FIMCASO" & CStr(R_Ldr.R_iNvlCmd))
                     ' Branches left by the previous case's test now point at the address of the
                     ' test that action 6030 emits next.
                     R_sSubstRotulo("SEJA" & CStr(R_Ldr.R_iNvlCmd) & CStr(R_iSCont), CStr(R_iEndCod + 1))
@@ -1383,6 +1385,7 @@ RotErro:
                 ' Whatever still targets the label after the last case goes to the first
                 ' instruction after the statement.
                 R_sSubstRotulo("SEJA" & CStr(R_Ldr.R_iNvlCmd) & CStr(R_iSCont + 1), CStr(R_iEndCod + 1), 2)
+                R_sSubstRotulo("FIMCASO" & CStr(R_Ldr.R_iNvlCmd), CStr(R_iEndCod + 1))
                 R_Ldr.R_iNvlCmd = CShort(R_Ldr.R_iNvlCmd - 1)
 
                 '------------------------------------------------------------
