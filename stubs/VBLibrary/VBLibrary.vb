@@ -139,6 +139,7 @@ Namespace VBLibrary
         End Sub
     End Class
 
+    ''' <summary>A list box whose Width and Height, as Form_Resize sets them, are in twips.</summary>
     Public Class VB6ListBox
         Inherits ListBox
 
@@ -151,22 +152,6 @@ Namespace VBLibrary
             If Index < 0 Then Items.Add(Item) Else Items.Insert(Index, Item)
         End Sub
 
-        Public Shadows Property Left As Integer
-            Get
-                Return ParaTwips(MyBase.Left)
-            End Get
-            Set(ByVal value As Integer)
-                MyBase.Left = ParaPixels(value)
-            End Set
-        End Property
-        Public Shadows Property Top As Integer
-            Get
-                Return ParaTwips(MyBase.Top)
-            End Get
-            Set(ByVal value As Integer)
-                MyBase.Top = ParaPixels(value)
-            End Set
-        End Property
         Public Shadows Property Width As Integer
             Get
                 Return ParaTwips(MyBase.Width)
@@ -185,6 +170,7 @@ Namespace VBLibrary
         End Property
     End Class
 
+    ''' <summary>A button whose Left and Top, as Form_Resize sets them, are in twips.</summary>
     Public Class VB6CommandButton
         Inherits Button
 
@@ -202,22 +188,6 @@ Namespace VBLibrary
             End Get
             Set(ByVal value As Integer)
                 MyBase.Top = ParaPixels(value)
-            End Set
-        End Property
-        Public Shadows Property Width As Integer
-            Get
-                Return ParaTwips(MyBase.Width)
-            End Get
-            Set(ByVal value As Integer)
-                MyBase.Width = ParaPixels(value)
-            End Set
-        End Property
-        Public Shadows Property Height As Integer
-            Get
-                Return ParaTwips(MyBase.Height)
-            End Get
-            Set(ByVal value As Integer)
-                MyBase.Height = ParaPixels(value)
             End Set
         End Property
     End Class

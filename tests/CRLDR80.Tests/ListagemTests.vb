@@ -13,11 +13,15 @@ Public Class ListagemTests
         Return Application.OpenForms.OfType(Of fCodObj)().SingleOrDefault()
     End Function
 
-    <Fact>
-    Public Sub MostraOCodigoObjetoNaJanela()
+    Private Function AbreListagem() As fCodObj
         Editor.CR_iRSDLigado = True
         Editor.CR_ShowAssembly("R1")
-        Dim janela As fCodObj = Listagem()
+        Return Listagem()
+    End Function
+
+    <Fact>
+    Public Sub MostraOCodigoObjetoNaJanela()
+        Dim janela As fCodObj = AbreListagem()
         Assert.Equal("R1", janela.Text)
         Assert.Equal({
             "00001  7010  0, 1, 0, 0, QTD, 0         ;DCLVAR QTD Tipo: Num  L=0",
@@ -38,18 +42,14 @@ Public Class ListagemTests
 
     <Fact>
     Public Sub TraduzirFechaAListagemAberta()
-        Editor.CR_iRSDLigado = True
-        Editor.CR_ShowAssembly("R1")
-        Assert.NotNull(Listagem())
+        Assert.NotNull(AbreListagem())
         Assert.Equal(0S, Editor.CR_Traduz())
         Assert.Null(Listagem())
     End Sub
 
     <Fact>
     Public Sub RedimensionarAjustaALista()
-        Editor.CR_iRSDLigado = True
-        Editor.CR_ShowAssembly("R1")
-        Dim janela As fCodObj = Listagem()
+        Dim janela As fCodObj = AbreListagem()
         janela.Width = 3000
         Assert.Equal(7965, janela.Width)
         janela.ClientSize = New Drawing.Size(700, 400)

@@ -148,27 +148,17 @@ Public Class TraducaoTests
     <InlineData("QTD = RG01", 706, "RG01", 7)>
     <InlineData("QTD = RG40%", 707, "RG40", 6)>
     <InlineData("DT = 12/2020", 22, "12/2020", 6)>
-    Public Sub ErroLexico(ByVal fonte As String, ByVal erro As Integer, ByVal lexeme As String, ByVal posicao As Short)
-        FalhaSemDeixarCodigo(fonte, erro, lexeme, posicao)
-    End Sub
-
-    <Theory>
     <InlineData("FIM", 51, "FIM", 0)>
     <InlineData("SE QTD = 1 QTD = 2", 53, "", 19)>
     <InlineData("MENSAGEM(""x"" 0)", 55, "0", 13)>
     <InlineData("MENSAGEM ""x""; 0)", 59, "X", 11)>
     <InlineData("MENSAGEM(""x""; 0", 60, "", 16)>
     <InlineData("DESVIE 5", 57, "5", 7)>
-    Public Sub ErroSintatico(ByVal fonte As String, ByVal erro As Integer, ByVal lexeme As String, ByVal posicao As Short)
-        FalhaSemDeixarCodigo(fonte, erro, lexeme, posicao)
-    End Sub
-
-    <Theory>
     <InlineData("NOME = 1", 64, "1", 7)>
     <InlineData("QTD = TEMMOVIMENTO(999)", 93, "999", 19)>
     <InlineData("DESVIE :NUNCA", 95, "", 14)>
     <InlineData("EXECUTE @R1", 732, "R1", 9)>
-    Public Sub ErroSemantico(ByVal fonte As String, ByVal erro As Integer, ByVal lexeme As String, ByVal posicao As Short)
+    Public Sub ErroLexicoSintaticoOuSemantico(ByVal fonte As String, ByVal erro As Integer, ByVal lexeme As String, ByVal posicao As Short)
         FalhaSemDeixarCodigo(fonte, erro, lexeme, posicao)
     End Sub
 
