@@ -1018,10 +1018,10 @@ RotErro:
                     GoTo RotErro
                 End If
                 ' The code is the base plus an offset by operand kind whose last digit is the data
-                ' type: variable +typ, rubric +11, RI +20+typ, RG +30+typ, date constant +40,
-                ' numeric constant +41, string constant +42. Example: base 2100 with a Num variable gives 2101, EQL
+                ' type: variable +typ, rubric +11, RI +20+typ, RG +30+typ, numeric constant +41,
+                ' string constant +42. Example: base 2100 with a Num variable gives 2101, EQL
                 ' VAR(n).Num. Every comparison branches to FIMSE<level>, which 1030 or 1035
-                ' resolves later.
+                ' resolves later. A date constant gives +40.
                 Select Case R_RotLex.TOKEN.Codigo
                     Case 516
                         R_sGeraCod("", R_iCodOp + Format6(typ, "0#", 0, 0), R_Ldr.R_iEndVar, 0, 0, 0, "", "FIMSE" & CStr(R_Ldr.R_iNvlCmd))

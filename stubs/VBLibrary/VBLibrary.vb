@@ -35,7 +35,7 @@ Namespace VBLibrary
         End Sub
     End Class
 
-    ''' <summary>A VB6 fixed-length string: always Length characters, padded with spaces.</summary>
+    ''' <summary>A VB6 fixed-length string of Length characters; the component only declares one.</summary>
     Public Class VB6FixedString
         Public ReadOnly Property Length As Integer
         Public Sub New(ByVal length As Integer)
