@@ -238,6 +238,7 @@ Module R_RotLex
         R_vPalReservada(90).Tipo = -1
         R_vPalReservada(91).Tipo = -1
         R_vPalReservada(92).Tipo = 1
+        R_vPalReservada(93).Tipo = 1
         R_vPalReservada(94).Tipo = -1
         R_vPalReservada(95).Tipo = -1
         R_vPalReservada(96).Tipo = -1
@@ -327,7 +328,6 @@ ProxDaPilha:
                     lLex = R_fProximo()
                     GoTo ProxDaPilha
                 Case vbLf
-                    lLex = R_fProximo()
                     GoTo ProxDaPilha
                 Case "#"
                     ' Pay item reference: "#", digits, then V or R. Parsed at Rubrica.
@@ -349,9 +349,10 @@ ProxDaPilha:
                     Exit Function
                 Case """"
                     ' The closing quote is consumed. A CR also ends the text and is consumed with
-                    ' it, so that line break is not counted in R_iLinha.
+                    ' it, so that line break is not counted in R_iLinha. The end of the rule ends it
+                    ' too.
                     lLex = R_fProximo()
-                    Do While lLex <> """" And lLex <> vbCr
+                    Do While lLex <> """" And lLex <> vbCr And lLex <> ""
                         TOKEN.Lexeme = TOKEN.Lexeme & lLex
                         lLex = R_fProximo()
                     Loop
@@ -738,6 +739,7 @@ Barra:
             Else
                 CRLDR80.R_Ldr.Erro.Codigo = 22 'nro real mal formado
                 CRLDR80.R_Ldr.Erro.Descricao = ""
+                CRLDR80.R_Ldr.Erro.Tipo = CType(1, crEnumTipoErro)
                 R_fLexico = False
                 GoTo Terminou
             End If

@@ -163,6 +163,16 @@ Public Class TraducaoTests
     End Sub
 
     <Fact>
+    Public Sub TextoSemAspaDeFechamentoTerminaNoFimDaRegra()
+        Dim ret As Short = 0
+        Dim traducao As New Threading.Thread(Sub() ret = Traduz("MENSAGEM(""abc")) With {.IsBackground = True}
+        traducao.Start()
+        Assert.True(traducao.Join(30000), "the translation does not end")
+        Assert.Equal(-1S, ret)
+        Assert.Equal(55, Editor.CR_oCodErro)
+    End Sub
+
+    <Fact>
     Public Sub MaisDe32VariaveisDa74()
         Dim header As String = "{VAR "
         For i As Integer = 1 To 33
