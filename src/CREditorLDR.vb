@@ -146,6 +146,8 @@ Err_CR_GetItemPesquisa:
                 mOndeOcorreu = "Abertura Arq. Importação"
                 Exit Function
             End If
+            ' A file that an earlier import left open is closed first.
+            If Not R_fFimArq Then FileClose6(R_iArqImp)
             ' Setting both position and length to 0 makes the first LeCaracter read a line.
             R_fFimArq = False
             R_iArqImp = FreeFile6(0)
@@ -180,7 +182,7 @@ Retorno1:
                 mHeader = ""
                 CR_ExtraiRegra = 0
                 ' On success the import file stays open and the read position is kept, so the next
-                ' call in a non-single mode continues after this rule.
+                ' call in a non-single mode continues after this rule. A single-mode call closes it.
                 Exit Function
             Case 2
                 CR_ExtraiRegra = 1
@@ -692,7 +694,8 @@ fSalvaErr:
 
         R_sMontaTabSimb(mHeader)
 
-        Dim iRet As Short
+        ' A run-time error raised out of the translator leaves -1, a failed translation.
+        Dim iRet As Short = -1
         iRet = R_fTradutor()
         If iRet = 0 Then 'Objeto Compilado com Sucesso
             CR_Traduz = 0
@@ -982,6 +985,8 @@ fPesquisaErr:
             sComando = sComando & " WHERE regCodRegra='" & fEscapeAspas(mCodRegra) & "'"
         End If
 
+        ' A set left open by an earlier call is closed before it is replaced.
+        If Not mvarDset Is Nothing Then mvarDset.Close()
         mvarDset = R_oCnx.Execute(sComando, , 0)
 
         If mvarDset.EOF Then

@@ -218,7 +218,8 @@ LIterErr:
 
         lRegistro = mvarCn.Execute(mSql, , 0)
 
-        If lRegistro.EOF = False Then
+        ' A failed query leaves no set, and the pay item counts as not found.
+        If Not lRegistro Is Nothing AndAlso lRegistro.EOF = False Then
             ExisteRubrica = True
         End If
 
@@ -276,6 +277,7 @@ LIterErr:
         mSql = "SELECT * " & " FROM SIS_CODEXEC"
 		
 		mOndeOcorreu = "Método: MontaSet"
+        If Not mvarDset Is Nothing Then mvarDset.Close()
         mvarDset = Nothing
 
         ' With TotalSet on, no rule filter is added and the whole table is read.
