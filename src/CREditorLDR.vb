@@ -1135,7 +1135,7 @@ fCalcNroRegsErr:
     Public Function CR_ExisteRegra(ByVal pCodRegra As String) As Short
         Dim sComando As String
 
-        On Error GoTo fPesquisaErr
+        On Error GoTo fExisteRegraErr
         sComando = ""
         sLimpaRegErro()
 
@@ -1160,15 +1160,15 @@ fCalcNroRegsErr:
             End If
         End With
 
-fPesquisaExit:
+fExisteRegraExit:
         Exit Function
 
-fPesquisaErr:
+fExisteRegraErr:
         mCodErro = Err.Number
         mMsgErro = Err.Description
         mTipoErro = crEnumTipoErro.ERRO_SISTEMA
         CR_ExisteRegra = -1
-        Resume fPesquisaExit
+        Resume fExisteRegraExit
 
     End Function
     ''' <summary>
@@ -1203,7 +1203,7 @@ fPesquisaErr:
                 mMsgErro = "Regra não pode ser excluída porque está vinculada a " & Tab.Fields("c").Value & " Rubrica(s)!"
                 mTipoErro = crEnumTipoErro.ERRO_AVISO
                 mRetorno = 2
-                GoTo fRegraExit
+                GoTo fExcluiExit
             End If
         End If
 
@@ -1223,7 +1223,7 @@ fPesquisaErr:
 
         mRetorno = 0
 
-fRegraExit:
+fExcluiExit:
         Tab = Nothing
         Exit Sub
 

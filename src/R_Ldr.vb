@@ -949,13 +949,13 @@ Fim:
         R_RotLex.TOKEN.Classe = 7
         R_sMatch(530, 300)
         lStk.Push(1)
-        GoTo LRNADELETE
+        GoTo OPERANDO
 
 FECHA:
         R_sMatch(531, 304)
         Exit Sub
 
-LRNADELETE:
+OPERANDO:
         Select Case R_RotLex.TOKEN.Codigo
             Case 516, 519, 520, 522, 524
                 R_sMatch(R_RotLex.TOKEN.Codigo, 301)

@@ -176,7 +176,7 @@ Friend Class oCodObjeto
         End Set
     End Property
 	Public Function BuscaRI(ByVal pLexeme As String) As Short
-		On Error GoTo LIterErr
+		On Error GoTo LErro
 		Dim mSql As String
 		Dim lRegistro As ADODB.Recordset
 		
@@ -194,14 +194,14 @@ Friend Class oCodObjeto
             BuscaRI = Val(Mid(CStr(lRegistro.Fields("rgiCodigo").Value), 3))
 			R_Ldr.R_iRITipo = Val(lRegistro.Fields("rgiTipoDado").Value)
 		End If
-LIterSai: 
+LSai: 
 		lRegistro = Nothing
 		Exit Function
 		
-LIterErr: 
+LErro: 
 		BuscaRI = -1
 		R_Ldr.R_iRITipo = -1
-		Resume LIterSai
+		Resume LSai
 	End Function
 	Public Function ExisteRubrica(ByVal pRubCod As Short) As Boolean
         On Error Resume Next
@@ -226,7 +226,7 @@ LIterErr:
         lRegistro = Nothing
     End Function
 	Public Function GetTipoCmpUsr(ByVal pNroCampo As Short, ByRef rTipo As Short, ByRef rTam As Short) As Short
-		On Error GoTo LIterErr
+		On Error GoTo LErro
 		
 		Dim mSql As String
 		Dim lRegistro As ADODB.Recordset
@@ -255,15 +255,15 @@ LIterErr:
 			
 			GetTipoCmpUsr = 0
 		End If
-LIterSai: 
+LSai: 
 		lRegistro = Nothing
 		Exit Function
 		
-LIterErr: 
+LErro: 
 		GetTipoCmpUsr = -1
 		rTipo = 0
 		rTam = 0
-		Resume LIterSai
+		Resume LSai
 	End Function
 	Public WriteOnly Property TipoBanco() As Short
 		Set(ByVal nValor As Short)
