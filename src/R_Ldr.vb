@@ -1752,7 +1752,7 @@ Start:
         With Erro
             .Codigo = 0
             .Descricao = ""
-            .Tipo = 0
+            .Tipo = crEnumTipoErro.ERRO_SISTEMA
             .Onde = ""
         End With
 
@@ -1819,7 +1819,7 @@ Trata_Erro_Trad:
             With Erro
                 .Codigo = Err.Number
                 .Descricao = Err.Description
-                .Tipo = 0
+                .Tipo = crEnumTipoErro.ERRO_SISTEMA
                 .Onde = "Tradução"
             End With
         End If
@@ -1847,7 +1847,7 @@ Trata_Erro_Trad:
         ' Err.Raise(17) therefore reports this location and Tipo 1 from the last match.
         Erro.Onde = "Analisador Sintático (Match)"
         Erro.Descricao = ""
-        Erro.Tipo = 1
+        Erro.Tipo = crEnumTipoErro.ERRO_CODIGO
 
         ' A mismatch never advances the lexer. On a match the action runs first, while TOKEN still
         ' holds the matched token, and only then does R_fLexico move on. The action therefore sees

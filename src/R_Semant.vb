@@ -384,7 +384,7 @@ Module R_Semant
             Return False
         Else
             pRetorno = R_iStack(R_iSP)
-            R_iSP = CShort(R_iSP - 1)
+            R_iSP = R_iSP - 1
             Return True
         End If
     End Function
@@ -396,7 +396,7 @@ Module R_Semant
     ''' </summary>
     Public Sub R_sGeraCod(ByVal pLbl As String, ByVal pInstr As Short, ByVal pOp1 As Short, ByVal pOp2 As Short, ByVal pAux1 As Short, ByVal pAux2 As Short, ByRef pCst As String, ByVal pDsv As String)
         '--- Gera codigo executavel no array
-        R_iEndCod = CShort(R_iEndCod + 1)
+        R_iEndCod = R_iEndCod + 1
         ReDim Preserve R_vCodExec(R_iEndCod)
         With R_vCodExec(R_iEndCod)
             .Linha = R_iEndCod
@@ -428,7 +428,7 @@ Module R_Semant
     Public Sub R_sSubstRotulo(ByVal pRot As String, ByVal pEnd As String, Optional ByVal pTpCond As Short = 0)
         On Error GoTo RotErro
         Dim i As Short
-        For i = 0 To CShort(UBound6(R_vCodExec, 1))
+        For i = 0 To UBound6(R_vCodExec, 1)
             If pTpCond = 2 Then
                 If R_vCodExec(i).Desvio = pRot Then
                     R_vCodExec(i).Desvio = pEnd
@@ -473,7 +473,7 @@ RotErro:
         'Verifica se ha desvio para rotulo inexistente
         'e monta simbolos para geracao de codigo
         '----------------------------------------
-        For i = 1 To CShort(UBound6(R_vCodExec, 1))
+        For i = 1 To UBound6(R_vCodExec, 1)
             ' All targets are checked before the first GeraCodigo call, so a label that was never
             ' resolved stops the run before anything is written.
             If R_vCodExec(i).Desvio <> "" And Not IsNumeric6(R_vCodExec(i).Desvio) Then
@@ -490,7 +490,7 @@ RotErro:
         'Substitui rotulos no codigo executavel
         'por codigo binario a ser gravado em Imag-Exec
         '---------------------------------------------
-        For i = 1 To CShort(UBound6(R_vCodExec, 1))
+        For i = 1 To UBound6(R_vCodExec, 1)
             With R_Ldr.oCodObj
 
                 ' The rule code is passed upper-cased on every instruction.
@@ -536,9 +536,9 @@ RotErro:
     ''' </summary>
     Public Sub R_sPush(ByVal pValor As Short)
         'insere pValor no topo de pilha
-        R_iSP = CShort(R_iSP + 1)
+        R_iSP = R_iSP + 1
         If R_iSP > R_iSPTopo Then
-            R_iSPTopo = CShort(R_iSPTopo + 1)
+            R_iSPTopo = R_iSPTopo + 1
             ReDim Preserve R_iStack(R_iSPTopo)
         End If
         R_iStack(R_iSP) = pValor
@@ -964,7 +964,7 @@ RotErro:
                 ' level used in label names, so a nested statement gets its own FIMSE<level>.
                 ' Action 1035 lowers the level.
                 R_Ldr.R_fOpLog = 0
-                R_Ldr.R_iNvlCmd = CShort(R_Ldr.R_iNvlCmd + 1)
+                R_Ldr.R_iNvlCmd = R_Ldr.R_iNvlCmd + 1
 
             Case 1010
 
@@ -1076,7 +1076,7 @@ RotErro:
                 ' All remaining branches to the end of the statement resolve to the next
                 ' instruction; only then does the level drop.
                 R_sSubstRotulo("FIMSE" & CStr(R_Ldr.R_iNvlCmd), CStr(R_iEndCod + 1))
-                R_Ldr.R_iNvlCmd = CShort(R_Ldr.R_iNvlCmd - 1)
+                R_Ldr.R_iNvlCmd = R_Ldr.R_iNvlCmd - 1
 
 
                 '----------------------------------------------------------------------------------------------
@@ -1247,7 +1247,7 @@ RotErro:
                 ' Starts a program call. The parameter count is reset, and a new nesting level
                 ' keeps its FIMEXEC label apart from those of enclosing calls.
                 R_Ldr.R_iContParam = 0
-                R_Ldr.R_iNvlCmd = CShort(R_Ldr.R_iNvlCmd + 1)
+                R_Ldr.R_iNvlCmd = R_Ldr.R_iNvlCmd + 1
                 '------------------------------------------------------------
                 'NOME DO PROGRAMA ... Pode ser Cmp. P.EX. Num=1 ou Cmp/Grupo Alfanum.
                 '------------------------------------------------------------
@@ -1292,7 +1292,7 @@ RotErro:
                 ' Each parameter must match the name's type. 4500 + type pushes it as a constant,
                 ' and the count feeds action 5030.
                 R_sGeraCod("", 4500 + R_Ldr.R_iLValue, 0, 0, 0, 0, R_RotLex.TOKEN.Lexeme, "")
-                R_Ldr.R_iContParam = CShort(R_Ldr.R_iContParam + 1)
+                R_Ldr.R_iContParam = R_Ldr.R_iContParam + 1
                 '------------------------------------------------------------
             Case 5030      'SO PARAMETROS AUXILIARES MANDAM SER O FIM, NO PLBCRG
                 ' Emission order: parameter count, the name operand, its type (or 1 for a rubric
@@ -1323,7 +1323,7 @@ RotErro:
                 '------------------------------------------------------------
             Case 5035
                 R_sSubstRotulo("FIMEXEC" & CStr(R_Ldr.R_iNvlCmd), CStr(R_iEndCod + 1))
-                R_Ldr.R_iNvlCmd = CShort(R_Ldr.R_iNvlCmd - 1)
+                R_Ldr.R_iNvlCmd = R_Ldr.R_iNvlCmd - 1
 
                 '*********************************************************************************************
 
@@ -1336,7 +1336,7 @@ RotErro:
                 ' The case counter restarts for each statement, and the nesting level keeps the
                 ' labels of nested statements apart.
                 R_iSCont = 0
-                R_Ldr.R_iNvlCmd = CShort(R_Ldr.R_iNvlCmd + 1)
+                R_Ldr.R_iNvlCmd = R_Ldr.R_iNvlCmd + 1
                 '------------------------------------------------------------
             Case 6015      'Lvalue= Codigo ou saldo ou defdo saldo
                 ' The control variable's type. Every case value must have it (action 6030).
@@ -1357,7 +1357,7 @@ RotErro:
                 End Select
                 '------------------------------------------------------------
             Case 6020
-                R_iSCont = CShort(R_iSCont + 1)
+                R_iSCont = R_iSCont + 1
                 If R_iSCont > 1 Then 'QUEBRA LINHA DO FIMSE ANTERIOR Senao
                     ' From the second case on, a jump closes the previous case's body. Its target
                     ' FIMCASO<level> is the end of the statement, which action 6035 resolves.
@@ -1375,7 +1375,7 @@ RotErro:
                 ' The type is added onto R_iCodOp instead of assigned, so R_iCodOp must hold a
                 ' bare comparison base here. Example: 2100 with a Num control variable gives 2141,
                 ' EQL Const.Num.
-                R_iCodOp = CShort(R_iCodOp + (40 + R_iVarCase))
+                R_iCodOp = R_iCodOp + (40 + R_iVarCase)
 
                 ' The test carries label SEJA<level><k> and branches to SEJA<level><k+1>. That
                 ' label is resolved by the next case in 6020 or by 6035.
@@ -1386,7 +1386,7 @@ RotErro:
                 ' instruction after the statement.
                 R_sSubstRotulo("SEJA" & CStr(R_Ldr.R_iNvlCmd) & CStr(R_iSCont + 1), CStr(R_iEndCod + 1), 2)
                 R_sSubstRotulo("FIMCASO" & CStr(R_Ldr.R_iNvlCmd), CStr(R_iEndCod + 1))
-                R_Ldr.R_iNvlCmd = CShort(R_Ldr.R_iNvlCmd - 1)
+                R_Ldr.R_iNvlCmd = R_Ldr.R_iNvlCmd - 1
 
                 '------------------------------------------------------------
             Case 7010
@@ -1548,19 +1548,19 @@ RotErro:
                         ' R_iCodOp grows by the operand offset (+1 VAR, +2 RUB, +3 RI, +4 RG, +6
                         ' constant), so 20001 must set the base again before each use. ADD with a
                         ' variable gives 3101.
-                        R_iCodOp = CShort(R_iCodOp + 1)
+                        R_iCodOp = R_iCodOp + 1
                         R_sGeraCod("", R_iCodOp, R_Ldr.R_iEndVar, 0, 0, 0, "", "")
                     Case 519
-                        R_iCodOp = CShort(R_iCodOp + 2)
+                        R_iCodOp = R_iCodOp + 2
                         R_sGeraCod("", R_iCodOp, R_Ldr.R_iCodRub, R_RotLex.TOKEN.Campo, 0, 0, "", "")
                     Case 520
-                        R_iCodOp = CShort(R_iCodOp + 3)
+                        R_iCodOp = R_iCodOp + 3
                         R_sGeraCod("", R_iCodOp, R_Ldr.R_iCodRI, 0, 0, 0, "", "")
                     Case 522
-                        R_iCodOp = CShort(R_iCodOp + 6)
+                        R_iCodOp = R_iCodOp + 6
                         R_sGeraCod("", R_iCodOp, 0, 0, 0, 0, R_RotLex.TOKEN.Lexeme, "")
                     Case 524
-                        R_iCodOp = CShort(R_iCodOp + 4)
+                        R_iCodOp = R_iCodOp + 4
                         R_sGeraCod("", R_iCodOp, R_Ldr.R_iRGIdx, 0, 0, 0, "", "")
                     Case Else
                         R_Ldr.Erro.Codigo = 64
@@ -1708,7 +1708,7 @@ RotErro:
                     R_Ldr.Erro.Codigo = 74
                     GoTo RotErro
                 End If
-                For W1 = 0 To CShort(UBound6(R_RotLex.TSIMB, 1))
+                For W1 = 0 To UBound6(R_RotLex.TSIMB, 1)
                     R_sVarNome = R_RotLex.TSIMB(W1).Nome
                     ' Blank names are skipped. Each named symbol gets a DCLVAR with O1 its index,
                     ' O2 its type and the name as constant.
