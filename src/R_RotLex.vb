@@ -301,7 +301,6 @@ Module R_RotLex
         '               uma variável local para ajustar o bug.
 
         Dim lPilha As New System.Collections.Generic.Stack(Of Integer)
-        Dim lNro As Integer
         Dim lLex As String
         Dim rubricaLexema As String = ""
 
@@ -661,7 +660,7 @@ trata:
         With CRLDR80.R_Ldr.Erro
             .Codigo = Err.Number
             .Descricao = Err.Description
-            .Tipo = CType(0, crEnumTipoErro)
+            .Tipo = crEnumTipoErro.ERRO_SISTEMA
         End With
         R_fLexico = False
         Resume Saida
@@ -669,7 +668,7 @@ trata:
 ' Lexical errors: the branch that jumped here has already set Erro.Codigo.
 ErroLex:
 
-        CRLDR80.R_Ldr.Erro.Tipo = CType(1, crEnumTipoErro)
+        CRLDR80.R_Ldr.Erro.Tipo = crEnumTipoErro.ERRO_CODIGO
         R_fLexico = False
 
         Exit Function
@@ -739,7 +738,7 @@ Barra:
             Else
                 CRLDR80.R_Ldr.Erro.Codigo = 22 'nro real mal formado
                 CRLDR80.R_Ldr.Erro.Descricao = ""
-                CRLDR80.R_Ldr.Erro.Tipo = CType(1, crEnumTipoErro)
+                CRLDR80.R_Ldr.Erro.Tipo = crEnumTipoErro.ERRO_CODIGO
                 R_fLexico = False
                 GoTo Terminou
             End If
@@ -759,7 +758,7 @@ Terminou:
         ' lPilha holds the one entry pushed in the "-"/digit case. An empty stack raises runtime
         ' error 3, which trata handles.
         If lPilha.Count = 0 Then Err.Raise(3)
-        lNro = lPilha.Pop
+        lPilha.Pop()
         GoTo Saida
 
 Saida:
