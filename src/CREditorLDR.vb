@@ -725,7 +725,6 @@ fSalvaErr:
 
         Dim sComando As String
         Dim CLa As ADODB.Recordset
-        Dim vComentario As VB6FixedString = New VB6FixedString(250)
         On Error GoTo fBuscaClausulaErr
 
         sComando = "SELECT * FROM REM_REGRA_FONTE"
@@ -1246,7 +1245,6 @@ fExcluiErr:
         Dim i As Integer = 1
         Dim iTam As Integer = Len6(pFonte)
         Dim cAux As String = ""
-        Dim iTamCab As Integer = 0
 
         Do While cAux <> "}" And i <= iTam
 

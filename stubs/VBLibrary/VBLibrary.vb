@@ -35,14 +35,6 @@ Namespace VBLibrary
         End Sub
     End Class
 
-    ''' <summary>A VB6 fixed-length string of Length characters; the component only declares one.</summary>
-    Public Class VB6FixedString
-        Public ReadOnly Property Length As Integer
-        Public Sub New(ByVal length As Integer)
-            Me.Length = length
-        End Sub
-    End Class
-
     Public Module VisualBasic6_Support
         ''' <summary>Nothing to set up here: Microsoft.VisualBasic and Windows Forms need no start.</summary>
         Public Sub EnsureVB6LibraryInitialization()
