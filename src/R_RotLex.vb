@@ -291,7 +291,7 @@ Module R_RotLex
 
     ''' <summary>
     ''' Reads one token into TOKEN. Returns True with TOKEN.Codigo 999 once the text is exhausted.
-    ''' Returns False on error with CRLDR80.R_Ldr.Erro filled: Tipo 1 for lexical errors, Tipo 0 for
+    ''' Returns False on error with R_Ldr.Erro filled: Tipo 1 for lexical errors, Tipo 0 for
     ''' runtime errors caught by trata.
     ''' </summary>
     Public Function R_fLexico() As Boolean
@@ -323,7 +323,7 @@ ProxDaPilha:
                 Case vbCr
                     ' Lines are counted on CR only. The character after a CR is consumed unread,
                     ' as the LF of a CR LF pair.
-                    CRLDR80.R_Ldr.R_iLinha = CRLDR80.R_Ldr.R_iLinha + 1
+                    R_Ldr.R_iLinha = R_Ldr.R_iLinha + 1
                     lLex = R_fProximo()
                     GoTo ProxDaPilha
                 Case vbLf
@@ -337,7 +337,7 @@ ProxDaPilha:
                     ' consumed; any other terminator is pushed back. Only the first 10 characters
                     ' are kept.
                     lLex = R_fProximo()
-                    Do While CRLDR80.R_Ldr.oDLL.CR_fIsLetra(lLex) Or CRLDR80.R_Ldr.oDLL.CR_fIsDigito(lLex)
+                    Do While R_Ldr.oDLL.CR_fIsLetra(lLex) Or R_Ldr.oDLL.CR_fIsDigito(lLex)
                         TOKEN.Lexeme = TOKEN.Lexeme & lLex
                         lLex = R_fProximo()
                     Loop
@@ -374,14 +374,14 @@ ProxDaPilha:
                         lLex = R_fProximo()
                     Loop
                     If lLex = vbCr Then
-                        CRLDR80.R_Ldr.R_iLinha = CRLDR80.R_Ldr.R_iLinha + 1
+                        R_Ldr.R_iLinha = R_Ldr.R_iLinha + 1
                     End If
                     ' Consumes the LF after the CR.
                     lLex = R_fProximo()
                     GoTo ProxDaPilha
                 Case "@"
                     lLex = R_fProximo()
-                    Do While CRLDR80.R_Ldr.oDLL.CR_fIsLetra(lLex) Or CRLDR80.R_Ldr.oDLL.CR_fIsDigito(lLex)
+                    Do While R_Ldr.oDLL.CR_fIsLetra(lLex) Or R_Ldr.oDLL.CR_fIsDigito(lLex)
                         TOKEN.Lexeme = TOKEN.Lexeme & lLex
                         lLex = R_fProximo()
                     Loop
@@ -505,22 +505,22 @@ ProxDaPilha:
                     If lLex = "I" Then
                         TOKEN.Lexeme = TOKEN.Lexeme & lLex
                         lLex = R_fProximo()
-                        If Not CRLDR80.R_Ldr.oDLL.CR_fIsDigito(lLex) Then
+                        If Not R_Ldr.oDLL.CR_fIsDigito(lLex) Then
                             GoTo Letras
                         Else
                             TOKEN.Lexeme = TOKEN.Lexeme & lLex
                             lLex = R_fProximo()
-                            Do While CRLDR80.R_Ldr.oDLL.CR_fIsDigito(lLex)
+                            Do While R_Ldr.oDLL.CR_fIsDigito(lLex)
                                 TOKEN.Lexeme = TOKEN.Lexeme & lLex
                                 lLex = R_fProximo()
                             Loop
                             ' An RI name not found by BuscaRI is error 66.
-                            CRLDR80.R_Ldr.R_iCodRI = CRLDR80.R_Ldr.oCodObj.BuscaRI(TOKEN.Lexeme)
-                            If CRLDR80.R_Ldr.R_iCodRI = -1 Then
-                                CRLDR80.R_Ldr.Erro.Codigo = 66
+                            R_Ldr.R_iCodRI = R_Ldr.oCodObj.BuscaRI(TOKEN.Lexeme)
+                            If R_Ldr.R_iCodRI = -1 Then
+                                R_Ldr.Erro.Codigo = 66
                                 GoTo ErroLex
                             Else
-                                TOKEN.Tipo = CRLDR80.R_Ldr.R_iRITipo
+                                TOKEN.Tipo = R_Ldr.R_iRITipo
                                 R_iPosTexto = R_iPosTexto - 1
                                 TOKEN.Codigo = 520 'cod_indice
                                 TOKEN.Classe = TipoClasse.R4 'Classe constante ou var sem indice
@@ -530,21 +530,21 @@ ProxDaPilha:
                     ElseIf lLex = "G" Then
                         TOKEN.Lexeme = TOKEN.Lexeme & lLex
                         lLex = R_fProximo()
-                        If Not CRLDR80.R_Ldr.oDLL.CR_fIsDigito(lLex) Then
+                        If Not R_Ldr.oDLL.CR_fIsDigito(lLex) Then
                             GoTo Letras
                         Else
                             TOKEN.Lexeme = TOKEN.Lexeme & lLex
                             lLex = R_fProximo()
-                            If Not CRLDR80.R_Ldr.oDLL.CR_fIsDigito(lLex) Then
+                            If Not R_Ldr.oDLL.CR_fIsDigito(lLex) Then
                                 GoTo Letras
                             Else
                                 TOKEN.Lexeme = TOKEN.Lexeme & lLex
                                 ' Lexeme is "RG" plus exactly two digits, e.g. "RG05" gives index
                                 ' 5. Only 01 to 32 are accepted; "RG00" or "RG40" is error 707.
-                                CRLDR80.R_Ldr.R_iRGIdx = CShort(Val(Mid(TOKEN.Lexeme, 3)))
-                                If CRLDR80.R_Ldr.R_iRGIdx < 1 Or CRLDR80.R_Ldr.R_iRGIdx > 32 Then
+                                R_Ldr.R_iRGIdx = CShort(Val(Mid(TOKEN.Lexeme, 3)))
+                                If R_Ldr.R_iRGIdx < 1 Or R_Ldr.R_iRGIdx > 32 Then
 
-                                    CRLDR80.R_Ldr.Erro.Codigo = 707 'Tamanho de variável grande
+                                    R_Ldr.Erro.Codigo = 707 'Tamanho de variável grande
                                     GoTo ErroLex
                                 End If
                                 lLex = R_fProximo()
@@ -558,7 +558,7 @@ ProxDaPilha:
                                 ElseIf lLex = "$" Then
                                     TOKEN.Tipo = TipoDado.textoTipo
                                 Else
-                                    CRLDR80.R_Ldr.Erro.Codigo = 706 'Tipo do Grupo não definido
+                                    R_Ldr.Erro.Codigo = 706 'Tipo do Grupo não definido
                                     GoTo ErroLex
                                 End If
                                 TOKEN.Codigo = 524 'cod_grupo
@@ -575,8 +575,8 @@ Rubrica:
                     TOKEN.Lexeme = lLex
                     TOKEN.Tipo = TipoDado.LongaTipo
                     lLex = R_fProximo()
-                    If CRLDR80.R_Ldr.oDLL.CR_fIsDigito(lLex) Then
-                        Do While CRLDR80.R_Ldr.oDLL.CR_fIsDigito(lLex)
+                    If R_Ldr.oDLL.CR_fIsDigito(lLex) Then
+                        Do While R_Ldr.oDLL.CR_fIsDigito(lLex)
                             TOKEN.Lexeme = TOKEN.Lexeme & lLex
                             lLex = R_fProximo()
                         Loop
@@ -589,11 +589,11 @@ Rubrica:
                             TOKEN.Lexeme = TOKEN.Lexeme & lLex
                             TOKEN.Campo = TipoDado.RealTipo
                         Else
-                            CRLDR80.R_Ldr.Erro.Codigo = 71 'Tipo(Loc) de variável não especificada
+                            R_Ldr.Erro.Codigo = 71 'Tipo(Loc) de variável não especificada
                             GoTo ErroLex
                         End If
                     Else
-                        CRLDR80.R_Ldr.Erro.Codigo = 72 'codigo de rubrica nao especificado
+                        R_Ldr.Erro.Codigo = 72 'codigo de rubrica nao especificado
                         GoTo ErroLex
                     End If
                     TOKEN.Classe = TipoClasse.R5 'RUBRICA
@@ -604,25 +604,25 @@ Rubrica:
                     If R_fExisteRub(rubricaLexema, VB.Right(TOKEN.Lexeme, 1)) <> -1 Then
                         ' The number must fit in a Short; a larger value raises an overflow that
                         ' trata handles.
-                        CRLDR80.R_Ldr.R_iCodRub = CShort(Val(rubricaLexema))
+                        R_Ldr.R_iCodRub = CShort(Val(rubricaLexema))
                         TOKEN.Codigo = 519 'cod_rubrica
                         Exit Function
                     Else
-                        CRLDR80.R_Ldr.Erro.Codigo = 65
+                        R_Ldr.Erro.Codigo = 65
                         GoTo ErroLex
                     End If
                 Case Else
                     ' Identifiers must start with a letter. Anything else not matched above is
                     ' error 77.
-                    If CRLDR80.R_Ldr.oDLL.CR_fIsLetra(lLex) Then
+                    If R_Ldr.oDLL.CR_fIsLetra(lLex) Then
                         TOKEN.Lexeme = TOKEN.Lexeme & lLex
                         lLex = R_fProximo()
                     Else
-                        CRLDR80.R_Ldr.Erro.Codigo = 77 'Conteudo nao esta de acordo com o Finalidade
+                        R_Ldr.Erro.Codigo = 77 'Conteudo nao esta de acordo com o Finalidade
                         GoTo ErroLex
                     End If
 Letras:
-                    Do While CRLDR80.R_Ldr.oDLL.CR_fIsLetra(lLex) Or CRLDR80.R_Ldr.oDLL.CR_fIsDigito(lLex)
+                    Do While R_Ldr.oDLL.CR_fIsLetra(lLex) Or R_Ldr.oDLL.CR_fIsDigito(lLex)
                         TOKEN.Lexeme = TOKEN.Lexeme & lLex
                         lLex = R_fProximo()
                     Loop
@@ -638,14 +638,14 @@ Letras:
                     Else
                         ' Variable lookup ignores case. An undeclared name is error 65, the same
                         ' code as an undeclared pay item.
-                        CRLDR80.R_Ldr.R_iEndVar = R_fExisteVar(TOKEN.Lexeme)
-                        If CRLDR80.R_Ldr.R_iEndVar <> -1 Then
-                            TOKEN.Tipo = TSIMB(CRLDR80.R_Ldr.R_iEndVar).Tipo
+                        R_Ldr.R_iEndVar = R_fExisteVar(TOKEN.Lexeme)
+                        If R_Ldr.R_iEndVar <> -1 Then
+                            TOKEN.Tipo = TSIMB(R_Ldr.R_iEndVar).Tipo
                             TOKEN.Codigo = 516 'cod_var
                             TOKEN.Classe = TipoClasse.R4
                             Exit Function
                         Else
-                            CRLDR80.R_Ldr.Erro.Codigo = 65
+                            R_Ldr.Erro.Codigo = 65
                             GoTo ErroLex
                         End If
                     End If
@@ -657,7 +657,7 @@ Letras:
 ' Runtime errors, including the one raised at Terminou, land here with Erro.Tipo 0 and the runtime
 ' error number as the code.
 trata:
-        With CRLDR80.R_Ldr.Erro
+        With R_Ldr.Erro
             .Codigo = Err.Number
             .Descricao = Err.Description
             .Tipo = crEnumTipoErro.ERRO_SISTEMA
@@ -668,7 +668,7 @@ trata:
 ' Lexical errors: the branch that jumped here has already set Erro.Codigo.
 ErroLex:
 
-        CRLDR80.R_Ldr.Erro.Tipo = crEnumTipoErro.ERRO_CODIGO
+        R_Ldr.Erro.Tipo = crEnumTipoErro.ERRO_CODIGO
         R_fLexico = False
 
         Exit Function
@@ -684,7 +684,7 @@ Literal:
         ' read as A followed by the literal "-1", while "A - 1" gives the 507 operator.
         If lLex = "-" Then
             lLex = R_fProximo()
-            If Not CRLDR80.R_Ldr.oDLL.CR_fIsDigito(lLex) Then
+            If Not R_Ldr.oDLL.CR_fIsDigito(lLex) Then
                 R_iPosTexto = R_iPosTexto - 1
                 TOKEN.Codigo = 507 'COD_REG
                 TOKEN.Classe = TipoClasse.R3
@@ -695,18 +695,18 @@ Literal:
         End If
 LContinua1:
         lLex = R_fProximo()
-        If CRLDR80.R_Ldr.oDLL.CR_fIsDigito(lLex) Then
+        If R_Ldr.oDLL.CR_fIsDigito(lLex) Then
             TOKEN.Lexeme = TOKEN.Lexeme & lLex
             GoTo LContinua1
         ElseIf lLex = "," Then
             rubricaLexema = lLex
             lLex = R_fProximo()
-            If CRLDR80.R_Ldr.oDLL.CR_fIsDigito(lLex) Then
+            If R_Ldr.oDLL.CR_fIsDigito(lLex) Then
                 TOKEN.Lexeme = TOKEN.Lexeme & rubricaLexema
                 TOKEN.Lexeme = TOKEN.Lexeme & lLex
 LContinua3:
                 lLex = R_fProximo()
-                If CRLDR80.R_Ldr.oDLL.CR_fIsDigito(lLex) Then
+                If R_Ldr.oDLL.CR_fIsDigito(lLex) Then
                     TOKEN.Lexeme = TOKEN.Lexeme & lLex
                     GoTo LContinua3
                 Else
@@ -728,7 +728,7 @@ LContinua3:
         End If
 Barra:
         lLex = R_fProximo()
-        If CRLDR80.R_Ldr.oDLL.CR_fIsDigito(lLex) Then
+        If R_Ldr.oDLL.CR_fIsDigito(lLex) Then
             TOKEN.Lexeme = TOKEN.Lexeme & lLex
             GoTo Barra
         Else
@@ -736,16 +736,16 @@ Barra:
             If lLex = "/" Then
                 TOKEN.Lexeme = TOKEN.Lexeme & lLex
             Else
-                CRLDR80.R_Ldr.Erro.Codigo = 22 'nro real mal formado
-                CRLDR80.R_Ldr.Erro.Descricao = ""
-                CRLDR80.R_Ldr.Erro.Tipo = crEnumTipoErro.ERRO_CODIGO
+                R_Ldr.Erro.Codigo = 22 'nro real mal formado
+                R_Ldr.Erro.Descricao = ""
+                R_Ldr.Erro.Tipo = crEnumTipoErro.ERRO_CODIGO
                 R_fLexico = False
                 GoTo Terminou
             End If
         End If
 LContinua2:
         lLex = R_fProximo()
-        If CRLDR80.R_Ldr.oDLL.CR_fIsDigito(lLex) Then
+        If R_Ldr.oDLL.CR_fIsDigito(lLex) Then
             TOKEN.Lexeme = TOKEN.Lexeme & lLex
             GoTo LContinua2
         End If
